@@ -26,7 +26,7 @@ Partial Public Class VisitorDBDataContext
 	End Sub
 	
 	Public Sub New(ByVal connection As String)
-		MyBase.New(connection, mappingSource)
+		MyBase.New(New SqlServerConnection(connection), mappingSource)
 		OnCreated
 	End Sub
 	

@@ -1,0 +1,1 @@
+<%@ Application Inherits="VisitorManagementSystem.MvcApplication" Language="VB" %>
