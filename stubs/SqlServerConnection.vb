@@ -61,21 +61,24 @@ Public Class SqlServerConnection
     End Sub
 
     Protected Overrides Function BeginDbTransaction(ByVal isolationLevel As IsolationLevel) As DbTransaction
-        Return inner.BeginTransaction(isolationLevel)
+        Return New SqlServerTransaction(Me, inner.BeginTransaction(isolationLevel))
     End Function
 
     Protected Overrides Function CreateDbCommand() As DbCommand
-        Return New SqlServerCommand(inner.CreateCommand())
+        Return New SqlServerCommand(Me, inner.CreateCommand())
     End Function
 End Class
 
 Public Class SqlServerCommand
     Inherits DbCommand
 
+    Private ReadOnly connection As SqlServerConnection
     Private ReadOnly inner As MySqlCommand
     Private text As String
+    Private wrappedTransaction As SqlServerTransaction
 
-    Public Sub New(ByVal command As MySqlCommand)
+    Public Sub New(ByVal connection As SqlServerConnection, ByVal command As MySqlCommand)
+        Me.connection = connection
         inner = command
     End Sub
 
@@ -119,7 +122,7 @@ Public Class SqlServerCommand
 
     Protected Overrides Property DbConnection As DbConnection
         Get
-            Return inner.Connection
+            Return connection
         End Get
         Set(ByVal value As DbConnection)
         End Set
@@ -133,10 +136,11 @@ Public Class SqlServerCommand
 
     Protected Overrides Property DbTransaction As DbTransaction
         Get
-            Return inner.Transaction
+            Return wrappedTransaction
         End Get
         Set(ByVal value As DbTransaction)
-            inner.Transaction = CType(value, MySqlTransaction)
+            wrappedTransaction = CType(value, SqlServerTransaction)
+            inner.Transaction = If(wrappedTransaction Is Nothing, Nothing, wrappedTransaction.Inner)
         End Set
     End Property
 
@@ -154,14 +158,14 @@ Public Class SqlServerCommand
     Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
         Dim returnValue = Rewrite()
         Dim reader = inner.ExecuteReader(behavior)
-        If returnValue IsNot Nothing Then returnValue.Value = 0
+        PutBack(returnValue)
         Return reader
     End Function
 
     Public Overrides Function ExecuteNonQuery() As Integer
         Dim returnValue = Rewrite()
         Dim count = inner.ExecuteNonQuery()
-        If returnValue IsNot Nothing Then returnValue.Value = 0
+        PutBack(returnValue)
         Return count
     End Function
 
@@ -170,28 +174,73 @@ Public Class SqlServerCommand
         Return inner.ExecuteScalar()
     End Function
 
+    Private returnIndex As Integer
+
+    ''' <summary>
+    ''' The caller reads the return value by its index once the procedure has run: MariaDB's CALL
+    ''' returns none, so it is 0, as a procedure without RETURN gives on SQL Server.
+    ''' </summary>
+    Private Sub PutBack(ByVal returnValue As MySqlParameter)
+        If returnValue Is Nothing Then Return
+        returnValue.Value = 0
+        inner.Parameters.Insert(returnIndex, returnValue)
+    End Sub
+
     ''' <summary>
     ''' Puts the T-SQL into MariaDB's form. For EXEC, the return-value parameter is taken out and
-    ''' handed back, so the caller can set it once the procedure has run.
+    ''' handed back for PutBack.
     ''' </summary>
-    Private Function Rewrite() As DbParameter
+    Private Function Rewrite() As MySqlParameter
         Dim sql = Regex.Replace(text, "\[([^\]]*)\]", "`$1`")
         Dim top = Regex.Match(sql, "^\s*SELECT\s+TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase)
         If top.Success Then
             sql = "SELECT" & sql.Substring(top.Length) & " LIMIT " & top.Groups(1).Value
         End If
-        Dim returnValue As DbParameter = Nothing
+        Dim returnValue As MySqlParameter = Nothing
         Dim exec = Regex.Match(sql, "^\s*EXEC\s+(@\w+\s*=\s*)?(\S+)\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If exec.Success Then
             Dim args = From a In Regex.Matches(exec.Groups(3).Value, "@\w+\s*=\s*(@\w+)").Cast(Of Match)() Select a.Groups(1).Value
             sql = "CALL " & exec.Groups(2).Value.Replace("`", "") & "(" & String.Join(", ", args) & ")"
             If exec.Groups(1).Success Then
                 Dim name = exec.Groups(1).Value.Split("="c)(0).Trim()
-                returnValue = inner.Parameters(name)
-                inner.Parameters.Remove(returnValue)
+                returnIndex = inner.Parameters.IndexOf(name)
+                returnValue = inner.Parameters(returnIndex)
+                inner.Parameters.RemoveAt(returnIndex)
             End If
         End If
         inner.CommandText = sql
         Return returnValue
     End Function
+End Class
+
+Public Class SqlServerTransaction
+    Inherits DbTransaction
+
+    Private ReadOnly connection As SqlServerConnection
+    Public ReadOnly Inner As MySqlTransaction
+
+    Public Sub New(ByVal connection As SqlServerConnection, ByVal transaction As MySqlTransaction)
+        Me.connection = connection
+        Inner = transaction
+    End Sub
+
+    Protected Overrides ReadOnly Property DbConnection As DbConnection
+        Get
+            Return connection
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property IsolationLevel As IsolationLevel
+        Get
+            Return Inner.IsolationLevel
+        End Get
+    End Property
+
+    Public Overrides Sub Commit()
+        Inner.Commit()
+    End Sub
+
+    Public Overrides Sub Rollback()
+        Inner.Rollback()
+    End Sub
 End Class

@@ -165,7 +165,7 @@ Public Class HomeController
             collection("company") = collection("company").Trim
 
             '値を保持
-            collection("company_value") = collection("company")
+            ViewData("company_value") = collection("company")
 
             '訪問者を抽出
             Dim conStr = Util.GetConnectionString()
