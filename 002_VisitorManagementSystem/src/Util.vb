@@ -52,7 +52,9 @@ Public Class Util
         If regKey2 Is Nothing Then
             Return ""
         End If
-        Return regKey2.GetValue(Value, "").ToString()
+        Dim regValue As String = regKey2.GetValue(Value, "").ToString()
+        regKey2.Close()
+        Return regValue
     End Function
 
     Public Shared Function GetDataName(keyNo As String, Code As String) As String
