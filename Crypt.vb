@@ -31,15 +31,15 @@ Public Class Crypt
     ''' </summary>
     Public Shared Function DecryptTripleDES(sKey As String, sOut As String) As String
         '3DES暗号プロバイダの作成
-        Dim des2 As New TripleDESCryptoServiceProvider()
+        Dim des As New TripleDESCryptoServiceProvider()
         'MD5ハッシュ値の作成（3DESの鍵長は16byteなので）
         Dim md5service As New MD5CryptoServiceProvider()
         '鍵の設定
-        des2.Key = md5service.ComputeHash(ASCIIEncoding.ASCII.GetBytes(sKey))
+        des.Key = md5service.ComputeHash(ASCIIEncoding.ASCII.GetBytes(sKey))
         'ECBモード
-        des2.Mode = CipherMode.ECB
+        des.Mode = CipherMode.ECB
         ''''DECRYPTION''''
-        Dim decryptor As ICryptoTransform = des2.CreateDecryptor()
+        Dim decryptor As ICryptoTransform = des.CreateDecryptor()
         ' Input must be Base64 from EncryptTripleDES. Invalid Base64 throws FormatException.
         Dim out_bytes As Byte() = Convert.FromBase64String(sOut)
         Return ASCIIEncoding.ASCII.GetString(decryptor.TransformFinalBlock(out_bytes, 0, out_bytes.Length))
@@ -72,10 +72,10 @@ Public Class Crypt
         Dim plainBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(PlainText)
 
         ' MD5暗号化クラスのインスタンスを作成
-        Dim des As New MD5CryptoServiceProvider()
+        Dim md5service As New MD5CryptoServiceProvider()
 
         ' ソースをハッシュ値に変換
-        cipherBytes = des.ComputeHash(plainBytes)
+        cipherBytes = md5service.ComputeHash(plainBytes)
 
         ' Base64で文字列に変換
         Return Convert.ToBase64String(cipherBytes)
@@ -86,10 +86,10 @@ Public Class Crypt
         Dim plainBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(PlainText)
 
         ' SHA1ハッシュクラスのインスタンスを作成
-        Dim des As New SHA1CryptoServiceProvider()
+        Dim sha1service As New SHA1CryptoServiceProvider()
 
         ' ソースをハッシュ値に変換
-        cipherBytes = des.ComputeHash(plainBytes)
+        cipherBytes = sha1service.ComputeHash(plainBytes)
 
         ' Base64で文字列に変換
         Return Convert.ToBase64String(cipherBytes)
@@ -100,10 +100,10 @@ Public Class Crypt
         Dim plainBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(PlainText)
 
         ' SHA256ハッシュクラスのインスタンスを作成
-        Dim des As New SHA256CryptoServiceProvider()
+        Dim sha256service As New SHA256CryptoServiceProvider()
 
         ' ソースをハッシュ値に変換
-        cipherBytes = des.ComputeHash(plainBytes)
+        cipherBytes = sha256service.ComputeHash(plainBytes)
 
         ' Base64で文字列に変換
         Return Convert.ToBase64String(cipherBytes)

@@ -46,14 +46,14 @@ Public Class Util
     ''' <returns>レジストリ値</returns>
     ''' <remarks>レジストリは Win7 x64 の場合、32bitと64bitの例の仕方に要注意。</remarks>
     Public Shared Function getRegValue(ByVal RegKeyPath As String, ByVal Value As String) As String
-        Dim regKey2 As Microsoft.Win32.RegistryKey
+        Dim regKey As Microsoft.Win32.RegistryKey
         ' Opened read-only under HKLM. A missing key returns "" instead of throwing.
-        regKey2 = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RegKeyPath, False)
-        If regKey2 Is Nothing Then
+        regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RegKeyPath, False)
+        If regKey Is Nothing Then
             Return ""
         End If
-        Dim regValue As String = regKey2.GetValue(Value, "").ToString()
-        regKey2.Close()
+        Dim regValue As String = regKey.GetValue(Value, "").ToString()
+        regKey.Close()
         Return regValue
     End Function
 
