@@ -61,7 +61,7 @@ Public Class Crypt
         ' 64 is only the starting capacity and the builder grows as needed.
         Dim hexString As New StringBuilder(64)
         For counter As Integer = 0 To bytes.Length - 1
-            hexString.Append([String].Format("{0:X2}", bytes(counter)))
+            hexString.Append(String.Format("{0:X2}", bytes(counter)))
         Next
         Return hexString.ToString()
     End Function

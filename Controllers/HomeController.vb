@@ -80,17 +80,17 @@ Public Class HomeController
         If Not record.START_DATE.HasValue Then
             ViewData("start_date") = ""
         Else
-            ViewData("start_date") = Date.Parse(record.START_DATE).ToString("yyyy/MM/dd HH:mm:ss")
+            ViewData("start_date") = record.START_DATE.Value.ToString("yyyy/MM/dd HH:mm:ss")
         End If
         If Not record.END_DATE.HasValue Then
             ViewData("end_date") = ""
         Else
-            ViewData("end_date") = Date.Parse(record.END_DATE).ToString("yyyy/MM/dd HH:mm:ss")
+            ViewData("end_date") = record.END_DATE.Value.ToString("yyyy/MM/dd HH:mm:ss")
         End If
         ViewData("registant_unit") = Util.GetHtmlEncode(record.REGISTRANT_UNIT)
         ViewData("registant_name") = Util.GetHtmlEncode(record.REGISTRANT_NAME)
         ViewData("contact_no") = Util.GetHtmlEncode(record.CONTACT_NO)
-        ViewData("create_date") = Date.Parse(record.CREATE_DATE).ToString("yyyy/MM/dd HH:mm:ss")
+        ViewData("create_date") = record.CREATE_DATE.ToString("yyyy/MM/dd HH:mm:ss")
 
         Return View()
     End Function
